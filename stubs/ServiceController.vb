@@ -35,25 +35,30 @@ Public Class ServiceController
         End Get
     End Property
 
+    Private ReadOnly Property ServiceFile As String
+        Get
+            Return Path.Combine(MachineFolder, ServiceName)
+        End Get
+    End Property
+
     Public ReadOnly Property Status As ServiceControllerStatus
         Get
             If Not Directory.Exists(MachineFolder) Then
                 Throw New InvalidOperationException("The service control manager of computer '" & MachineName & "' can't be reached.")
             End If
-            Dim strFile As String = Path.Combine(MachineFolder, ServiceName)
-            If Not File.Exists(strFile) Then
+            If Not File.Exists(ServiceFile) Then
                 Throw New InvalidOperationException("Service '" & ServiceName & "' is not found on computer '" & MachineName & "'.")
             End If
-            Return [Enum].Parse(GetType(ServiceControllerStatus), File.ReadAllText(strFile).Trim())
+            Return [Enum].Parse(GetType(ServiceControllerStatus), File.ReadAllText(ServiceFile).Trim())
         End Get
     End Property
 
     Public Sub Start()
-        File.WriteAllText(Path.Combine(MachineFolder, ServiceName), "Running")
+        File.WriteAllText(ServiceFile, "Running")
     End Sub
 
     Public Sub [Stop]()
-        File.WriteAllText(Path.Combine(MachineFolder, ServiceName), "Stopped")
+        File.WriteAllText(ServiceFile, "Stopped")
     End Sub
 
     Public Sub WaitForStatus(ByVal desiredStatus As ServiceControllerStatus, ByVal timeout As TimeSpan)
