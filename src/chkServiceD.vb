@@ -46,6 +46,7 @@ Public Class chkServiceD
             ' ステータス取得エラーメッセージの表示
             strErrMsg = strErrMsg & vbNewLine & exp.Message.ToString & vbNewLine
         Finally
+            objSvc.Dispose()
             objSvc = Nothing
         End Try
 
@@ -107,6 +108,8 @@ Public Class chkServiceD
 
             ' ステータス取得エラーメッセージの表示
             strErrMsg = strErrMsg & vbNewLine & exp.Message.ToString & vbNewLine
+        Finally
+            objSvc.Dispose()
         End Try
 
         ' エラー発生時でメッセージ表示可能な場合
@@ -162,6 +165,8 @@ Public Class chkServiceD
 
             ' ステータス取得エラーメッセージの表示
             strErrMsg = strErrMsg & vbNewLine & exp.Message.ToString & vbNewLine
+        Finally
+            objSvc.Dispose()
         End Try
 
         ' エラー発生時でメッセージ表示可能な場合

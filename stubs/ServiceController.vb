@@ -23,6 +23,7 @@ Public Class TimeoutException
 End Class
 
 Public Class ServiceController
+    Implements IDisposable
 
     Public Property ServiceName As String
     Public Property MachineName As String = "."
@@ -59,6 +60,10 @@ Public Class ServiceController
 
     Public Sub [Stop]()
         File.WriteAllText(ServiceFile, "Stopped")
+    End Sub
+
+    ' The files hold no handle, so there is nothing to release.
+    Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
 
     Public Sub WaitForStatus(ByVal desiredStatus As ServiceControllerStatus, ByVal timeout As TimeSpan)
